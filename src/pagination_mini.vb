@@ -1,0 +1,44 @@
+Imports System.Configuration
+Imports System.Web.UI.WebControls
+
+Public Class pagination_mini
+    Inherits System.Web.UI.UserControl
+
+    Private _TotalMatches As String
+    Public PageNum As String
+    Public BeginWord As String = ""
+    Public BeginNum As String = ""
+    Public EndNum As String = ""
+    Public TotalPages As String = ""
+
+    Public Property TotalMatches() As String
+        Get
+            Return _TotalMatches
+        End Get
+        Set(ByVal Value As String)
+            _TotalMatches = Value
+            If _TotalMatches <> "" And _TotalMatches <> "0" Then
+
+
+                Dim bf As New BaseFunctions
+                Dim bpp As New BasePathParser
+                Dim FileName As String = bf.GetFileName(Me.Context.Request.Url.AbsolutePath)
+                Dim i, j, k As Integer
+                PageNum = bpp.GetParameter(FileName, "~i-", "~", "1")
+                i = CType(_TotalMatches, Integer)
+                j = CType(PageNum, Integer)
+                k = CType(ConfigurationManager.AppSettings("ResultsPerPage"), Integer)
+
+
+                If i > k Then
+                    BeginNum = CType((j - 1) * k + 1, String)
+                    If j * k <= i Then EndNum = CType(j * k, String) Else EndNum = _TotalMatches
+                    TotalPages = CType(i \ k + 1, String)
+                Else
+                    BeginNum = "1"
+                    EndNum = _TotalMatches
+                End If
+            End If
+        End Set
+    End Property
+End Class

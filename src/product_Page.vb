@@ -1,0 +1,48 @@
+Imports Microsoft.VisualBasic
+Imports System.Web.UI
+Imports System.Xml
+Imports System.Web
+
+''' <summary>
+''' Product view for result type "3". Xml is bound exactly as given.
+''' </summary>
+Public Class product_Page
+    Inherits selvadorBaseControl
+
+    Public Xml As String = ""
+    Public FileName As String = (New BaseFunctions).GetFileName(Context.Request.Url.AbsolutePath)
+    Public ViewType As String
+
+    Public n As Integer = 1
+
+    Public Function SetXmlDataSource1() As String
+
+        SetXmlDataSource(Xml)
+
+        SetXmlDataSource1 = ""
+
+    End Function
+
+    Public Function SetViewType(ByVal CategoryFormID As String, ByVal CategoryFormUrl As String) As String
+        Dim hf As New HelpFunctions
+        Dim bf As New BasePathParser
+        Dim cp As ViewTypeChooser
+
+        ' A search.aspx path carries no parameters, so a link is built from the category URL and
+        ' id to read the view type and feed the chooser.
+        If FileName.IndexOf("search.aspx") > -1 Then
+            FileName = hf.CreateLinkFromUrl1AndBEFID(CategoryFormUrl, CategoryFormID)
+        End If
+
+        ' Lower-cased before it is handed to the chooser.
+        ViewType = hf.SetGetViewType(Context, bf.GetParameter(FileName, "~vt-", "~", "")).ToLower
+
+
+        cp = New ViewTypeChooser
+        cp.FileName = FileName
+        cp.ViewType = ViewType
+        SetViewType = cp.CreateViewTypeChooser()
+
+    End Function
+
+End Class
