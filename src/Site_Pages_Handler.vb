@@ -27,9 +27,9 @@ Public Class vPage : Inherits System.Web.UI.Page
         ' Main function to correct site correct page:
         Constans.LocalPath = Context.Server.MapPath("default.aspx")
         If Constans.LocalPath.Length > 0 Then
-            ' Keeps the folder up to and including the last backslash, so skin paths can be
+            ' Keeps the folder up to and including the last separator, so skin paths can be
             ' appended directly.
-            Constans.LocalPath = Constans.LocalPath.Substring(0, Constans.LocalPath.LastIndexOf("\") + 1)
+            Constans.LocalPath = Constans.LocalPath.Substring(0, Constans.LocalPath.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
         End If
         Dim PT As PageTypePathParser = New PageTypePathParser(FN)
 
@@ -41,8 +41,7 @@ Public Class vPage : Inherits System.Web.UI.Page
 
         Dim c As Control = Me.LoadControl(path)
         Me.Controls.Add(c)
-        Dim wr As HtmlTextWriter = New HtmlTextWriter(Context.Response.Output)
-        Me.RenderControl(wr)
+        Me.ProcessRequest(Context)
 
         ' Pages other than buy.aspx are publicly cacheable. An OutputCacheDuration of "600"
         ' expires them ten minutes after the request.

@@ -69,11 +69,7 @@ Public Class reviews_Page
             DirectCast(c, XmlDataSource).Data = AmazonXml
         End If
 
-        ' We have to do it to make sure that the imported nodes are the same used for the repeater
-        Dim c1 As Control = FindControl("AmazonRepeater")
-        If Not c1 Is Nothing Then
-            DirectCast(c1, Repeater).DataBind()
-        End If
+        ' Replacing Data rebinds AmazonRepeater, which is bound to it by DataSourceID.
 
 
         SetAmazonXmlDataSource = ""

@@ -24,8 +24,8 @@ Public Class selvadorAttributeList
     Public Keyword As String = ""
     Private Tips As String = ""
 
-    Dim doc As New Xml.XmlDocument
-    Dim root As Xml.XmlNode
+    Dim doc As New System.Xml.XmlDocument
+    Dim root As System.Xml.XmlNode
 
     Public Function SetPageType(ByVal ResultType As String) As String
         If ResultType = "2" Then
@@ -128,7 +128,7 @@ Public Class selvadorAttributeList
     Public Function AddTip(ByVal Title As String) As String
         Dim btp As String = ""
         If Not root Is Nothing Then
-            Dim a As Xml.XmlNode = root.SelectSingleNode("descendant::s[n=" & XPathLiteral(Title) & "]")
+            Dim a As System.Xml.XmlNode = root.SelectSingleNode("descendant::s[n=" & XPathLiteral(Title) & "]")
             If Not (a Is Nothing) Then
                 btp = "&nbsp;<span style=""cursor:pointer;"" onMouseover=""ddrivetip('" & a.Item("v").InnerText.Replace("""", "'").Replace("'", "\'") & "', 200)"" onMouseout=""hideddrivetip()""><img src=images/" & Constans.Skin & "/help_onyellow.gif border=0 align=absmiddle></span>"
             End If

@@ -35,20 +35,14 @@ Public Class selvadorBaseControl
 
         End If
 
-        ' Relies on the markup ids "XmlDataSource1" and "MyRepeater". When either is missing,
-        ' nothing is bound and no error is raised.
+        ' Relies on the markup id "XmlDataSource1". When it is missing, nothing is bound and no
+        ' error is raised. Replacing Data rebinds the repeater bound to it by DataSourceID
+        ' ("MyRepeater"), once; a second DataBind here would run its item templates twice.
         Dim Xds As Control = FindControl("XmlDataSource1")
 
         If Not Xds Is Nothing Then
             DirectCast(Xds, XmlDataSource).EnableCaching = False
             DirectCast(Xds, XmlDataSource).Data = _Xml
-
-            Dim c1 As Control = FindControl("MyRepeater")
-            If Not c1 Is Nothing Then
-
-                ' Rebinding after Data is replaced makes the repeater show the new data.
-                DirectCast(c1, Repeater).DataBind()
-            End If
         End If
     End Sub
 
