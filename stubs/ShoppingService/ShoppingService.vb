@@ -94,9 +94,8 @@ Module ShoppingService
 
     ''' <summary>The category's form with its parent's and its top-level category's, for the breadcrumbs.</summary>
     Function Forms(ByVal c As XElement) As Object()
-        Dim parent = If(c.Parent.Name = "category", c.Parent, c)
-        Dim top = c.AncestorsAndSelf("category").Last()
-        Return {Form("form", c), Form("parent-form", parent), Form("top-level-form", top)}
+        If c.Parent.Name <> "category" Then Return {Form("form", c)}
+        Return {Form("form", c), Form("parent-form", c.Parent), Form("top-level-form", c.Ancestors("category").Last())}
     End Function
 
     Function TaxonomyForm(ByVal c As XElement) As XElement

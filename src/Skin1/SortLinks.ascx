@@ -1,0 +1,2 @@
+<%@ Control Language="VB" Inherits="OblaRex.SortLinks" %>
+<div>Sort by: <%= SortString %></div>
