@@ -5,4 +5,19 @@ Public Module Site
         wc.Proxy = Nothing
         Return wc.DownloadString("http://127.0.0.1:8080/" & name)
     End Function
+
+    ''' <summary>The Location that the page redirects to.</summary>
+    Public Function GetRedirect(ByVal name As String) As String
+        Dim rq = CType(Net.WebRequest.Create("http://127.0.0.1:8080/" & name), Net.HttpWebRequest)
+        rq.Proxy = Nothing
+        rq.AllowAutoRedirect = False
+        Using rs = rq.GetResponse()
+            Return rs.Headers("Location")
+        End Using
+    End Function
+
+    ''' <summary>The buy links of a page, in page order.</summary>
+    Public Function BuyLinks(ByVal html As String) As List(Of String)
+        Return (From m In Text.RegularExpressions.Regex.Matches(html, "href=""(buy\.aspx\?l=[^""]+)""").Cast(Of Text.RegularExpressions.Match)() Select m.Groups(1).Value).ToList()
+    End Function
 End Module

@@ -40,7 +40,7 @@ Module ShoppingService
         Dim p = Function(key As String) If(q.ContainsKey(key), q(key), "")
         If p("ty") = "2" Then Return Taxonomy(p("befid"))
         Select Case p("sf")
-            Case "1" : Return Prices(Catalog.Descendants("product").FirstOrDefault(Function(x) x.@id = p("pid")), p("sb"), p("so"))
+            Case "1" : Return Prices(Catalog.Descendants("product").FirstOrDefault(Function(x) x.@id = p("pid")), If(p("sb") = "" AndAlso p("sby") = "1", "1", p("sb")), p("so"))
             Case "2" : Return Details(p("pid").Split("-"c))
             Case "3", "6" : Return List(FindCategory(p("befid")), p, p("sf") = "3")
         End Select
@@ -174,10 +174,10 @@ Module ShoppingService
                       <store-offers><%= offerPage.Select(Function(o) OfferElement(o)) %></store-offers>)
     End Function
 
-    ''' <summary>One product and its store offers (type 1), by price unless sb says otherwise.</summary>
+    ''' <summary>One product and its store offers (type 1), sorted as sb and so say.</summary>
     Function Prices(ByVal product As XElement, ByVal sb As String, ByVal so As String) As String
         If product Is Nothing Then Return Result("0")
-        Dim offers = Sorted(product.<offer>, If(sb = "", "1", sb), so, AddressOf Price, Function(o) o.@store)
+        Dim offers = Sorted(product.<offer>, sb, so, AddressOf Price, Function(o) o.@store)
         Return Result("1", Forms(product.Parent), ProductElement(product), <store-offers><%= offers.Select(Function(o) OfferElement(o)) %></store-offers>)
     End Function
 
