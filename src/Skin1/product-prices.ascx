@@ -14,7 +14,7 @@
 <img src="<%# XPath("product/@image") %>" alt="" width="120" />
 <p><%# XPath("product/description") %></p>
 <p><a href="i~p-<%# XPath("product/@id") & Constans.Ext %>">Product details</a> | <a href="r~p-<%# XPath("product/@id") & "~b-" & BEFID & AmazonItemID & Constans.Ext %>">Reviews</a></p>
-<uc:SortLinks runat="server" SortString="1Store--2,2Price--1" DefaultSortType="1" CategoryFormID='<%# XPath("form/@id") %>' CategoryFormUrl='<%# XPath("form/@url") %>' />
+<uc:SortLinks runat="server" SortString="1Store--2,2Price--1" DefaultSortType="1" CategoryFormUrl='<%# XPath("product/@url") %>' />
 <%# ResetID("") %>
 <table class="prices">
 <asp:Repeater runat="server" DataSource='<%# XPathSelect("store-offers/store-offer") %>'><ItemTemplate><%# AddID("") %>

@@ -86,16 +86,16 @@ Module ShoppingService
         Return Base & kind & c.@name & "-" & kw & "-" & values & "~kworg-" & kw & "~BEFID-" & c.@id
     End Function
 
-    Function Form(ByVal tag As String, ByVal c As XElement) As XElement
-        Dim f = <form id=<%= c.@id %> name=<%= c.@name %> url=<%= CategoryUrl(c) %>/>
+    Function Form(ByVal tag As String, ByVal c As XElement, Optional ByVal keyword As String = "") As XElement
+        Dim f = <form id=<%= c.@id %> name=<%= c.@name %> url=<%= CategoryUrl(c, keyword) %>/>
         f.Name = tag
         Return f
     End Function
 
-    ''' <summary>The category's form with its parent's and its top-level category's, for the breadcrumbs.</summary>
-    Function Forms(ByVal c As XElement) As Object()
-        If c.Parent.Name <> "category" Then Return {Form("form", c)}
-        Return {Form("form", c), Form("parent-form", c.Parent), Form("top-level-form", c.Ancestors("category").Last())}
+    ''' <summary>The category's form (its URL with the keyword) with its parent's and its top-level category's, for the breadcrumbs.</summary>
+    Function Forms(ByVal c As XElement, Optional ByVal keyword As String = "") As Object()
+        If c.Parent.Name <> "category" Then Return {Form("form", c, keyword)}
+        Return {Form("form", c, keyword), Form("parent-form", c.Parent), Form("top-level-form", c.Ancestors("category").Last())}
     End Function
 
     Function TaxonomyForm(ByVal c As XElement) As XElement
@@ -164,13 +164,13 @@ Module ShoppingService
                                                    url=<%= CategoryUrl(c, kw, String.Join("-", chosen.Concat({v.Key}))) %>/> %>
                                 </attribute>
             Dim page = Sorted(products, p("sb"), p("so"), Function(x) x.<offer>.Min(AddressOf Price), Function(x) x.@title).Skip(skip).Take(perPage)
-            Return Result("3", <total-matches><%= products.Count %></total-matches>, <keyword><%= kw %></keyword>, Forms(c), crumbs,
+            Return Result("3", <total-matches><%= products.Count %></total-matches>, <keyword><%= kw %></keyword>, Forms(c, kw), crumbs,
                           <attributes><%= groups %></attributes>, <products><%= page.Select(AddressOf ProductElement) %></products>)
         End If
         Dim offers = If(products.Count > 0, products.SelectMany(Function(x) x.<offer>), c.Descendants("offer").Where(Function(o) o.Parent Is c AndAlso Has(o.@title, kw))).ToList()
-        If offers.Count = 0 Then Return Result("0", <keyword><%= kw %></keyword>, Forms(c))
+        If offers.Count = 0 Then Return Result("0", <keyword><%= kw %></keyword>, Forms(c, kw))
         Dim offerPage = Sorted(offers, p("sb"), p("so"), AddressOf Price, Function(o) o.@store).Skip(skip).Take(perPage)
-        Return Result("2", <total-matches><%= offers.Count %></total-matches>, <keyword><%= kw %></keyword>, Forms(c), crumbs,
+        Return Result("2", <total-matches><%= offers.Count %></total-matches>, <keyword><%= kw %></keyword>, Forms(c, kw), crumbs,
                       <store-offers><%= offerPage.Select(Function(o) OfferElement(o)) %></store-offers>)
     End Function
 
