@@ -47,3 +47,19 @@ Public Class RoutingTests
         Assert.Equal("a~c-us.aspx", bpp.RemoveParameter("a~c-us~i-4.aspx", "~i-"))
     End Sub
 End Class
+
+Public Class BaseFunctionsTests
+    <Fact>
+    Public Sub StringRulesOfThePageNames()
+        Dim bf As New BaseFunctions
+        Assert.Equal("/BEFID-110", bf.AddIfNotEmpty("/BEFID-", "110", "20"))
+        Assert.Equal("/NM-20", bf.AddIfNotEmpty("/NM-", "", "20"))
+        Assert.Equal("", bf.AddIfNotEmpty("/ZC-", "", ""))
+        Assert.Equal("Televisions", bf.vSubString("x/xCH-Televisions~BEFID-1", "/xCH-", "~"))
+        Assert.Equal("Televisions", bf.vSubString("x/xPP-Televisions", "/xPP-", "-"))
+        Assert.Equal("", bf.vSubString("x/xPP-Televisions", "/xDN-", "-"))
+        Assert.Equal("d~c-Home_%26_Garden~b-1.aspx", bf.Csu("d~c-Home & Garden~b-1.aspx"))
+        Assert.Equal("m~c-TV.aspx", bf.GetFileName("/shop/m~c-TV.aspx"))
+        Assert.Equal("", bf.GetHtml2(""))
+    End Sub
+End Class
