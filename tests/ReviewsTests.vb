@@ -28,21 +28,18 @@ Public Class ReviewsTests
 
     <Fact>
     Public Sub PaginationShowsAWindowOfPagesAndTheNextCount()
-        Dim x = Constans.Ext
-        Web.HttpContext.Current = New Web.HttpContext(New Web.HttpRequest("", "http://127.0.0.1/r~p-1~b-2~i-11.aspx", ""), New Web.HttpResponse(New IO.StringWriter))
-        Try
-            Dim page As New reviews_Page
-            page.sPageNumber = "11"
-            Dim html = page.GetPaginationForReviews("58")
-            Assert.Contains("&#0183; <a href=""r~p-1~b-2~i-10.aspx"">10</a>", html)
-            Assert.Contains("<span class=pSelected>11</span>", html)
-            Assert.Contains("<a href=""r~p-1~b-2~i-12.aspx"">12</a>", html)
-            Assert.DoesNotContain("~i-9.", html)
-            Assert.Contains(">See next 3 &raquo;</a>", html)
-            page.sPageNumber = "12"
-            Assert.DoesNotContain("See next", page.GetPaginationForReviews("58"))
-        Finally
-            Web.HttpContext.Current = Nothing
-        End Try
+        InRequest("http://127.0.0.1/r~p-1~b-2~i-11.aspx",
+            Sub()
+                Dim page As New reviews_Page
+                page.sPageNumber = "11"
+                Dim html = page.GetPaginationForReviews("58")
+                Assert.Contains("&#0183; <a href=""r~p-1~b-2~i-10.aspx"">10</a>", html)
+                Assert.Contains("<span class=pSelected>11</span>", html)
+                Assert.Contains("<a href=""r~p-1~b-2~i-12.aspx"">12</a>", html)
+                Assert.DoesNotContain("~i-9.", html)
+                Assert.Contains(">See next 3 &raquo;</a>", html)
+                page.sPageNumber = "12"
+                Assert.DoesNotContain("See next", page.GetPaginationForReviews("58"))
+            End Sub)
     End Sub
 End Class

@@ -49,15 +49,13 @@ Public Class SearchTests
         Dim wc As New Net.WebClient
         wc.Proxy = New Net.WebProxy("http://127.0.0.1:8081")
         Web.HttpRuntime.Cache("TY2") = wc.DownloadString(New scFunctions().GetApiUrl() & "/TY-2")
-        Web.HttpContext.Current = New Web.HttpContext(New Web.HttpRequest("", "http://127.0.0.1/c~q-tv.aspx", ""), New Web.HttpResponse(New IO.StringWriter))
-        Try
-            Dim page As New type5Categories_Page
-            Assert.Equal("100", page.ConvertCategoryToBEFID("Electronics"))
-            Assert.Equal("110", page.ConvertCategoryToBEFID("Televisions"))
-            Assert.Equal("320", page.ConvertCategoryToBEFID("Children's Books"))
-            Assert.Equal("", page.ConvertCategoryToBEFID("Radios"))
-        Finally
-            Web.HttpContext.Current = Nothing
-        End Try
+        InRequest("http://127.0.0.1/c~q-tv.aspx",
+            Sub()
+                Dim page As New type5Categories_Page
+                Assert.Equal("100", page.ConvertCategoryToBEFID("Electronics"))
+                Assert.Equal("110", page.ConvertCategoryToBEFID("Televisions"))
+                Assert.Equal("320", page.ConvertCategoryToBEFID("Children's Books"))
+                Assert.Equal("", page.ConvertCategoryToBEFID("Radios"))
+            End Sub)
     End Sub
 End Class

@@ -20,4 +20,15 @@ Public Module Site
     Public Function BuyLinks(ByVal html As String) As List(Of String)
         Return (From m In Text.RegularExpressions.Regex.Matches(html, "href=""(buy\.aspx\?l=[^""]+)""").Cast(Of Text.RegularExpressions.Match)() Select m.Groups(1).Value).ToList()
     End Function
+
+    ''' <summary>Runs a test of a control inside a request for the given page, outside the site.</summary>
+    Public Sub InRequest(ByVal url As String, ByVal test As Action)
+        Dim ext = Constans.Ext ' the settings are read before a request exists, as in the site
+        Web.HttpContext.Current = New Web.HttpContext(New Web.HttpRequest("", url, ""), New Web.HttpResponse(New IO.StringWriter))
+        Try
+            test()
+        Finally
+            Web.HttpContext.Current = Nothing
+        End Try
+    End Sub
 End Module
