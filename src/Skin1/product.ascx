@@ -6,6 +6,13 @@
 <%@ Register TagPrefix="uc" TagName="pagination_mini" Src="pagination_mini.ascx" %>
 <%@ Register TagPrefix="ob" Namespace="OblaRex" Assembly="OblaRex" %>
 <uc:LogoSearchBox runat="server" />
+<div id="tip" style="display:none;position:absolute;background:#ffffe0;border:1px solid #999;padding:4px"></div>
+<script type="text/javascript">
+var tipX = 0, tipY = 0;
+document.onmousemove = function (e) { tipX = e.pageX; tipY = e.pageY; };
+function ddrivetip(text, width) { var t = document.getElementById("tip"); t.innerHTML = text; t.style.width = width + "px"; t.style.left = (tipX + 12) + "px"; t.style.top = (tipY + 12) + "px"; t.style.display = "block"; }
+function hideddrivetip() { document.getElementById("tip").style.display = "none"; }
+</script>
 <% SetXmlDataSource1() %>
 <uc:NavString ID="nav" runat="server" />
 <ob:selvadorAttributeList ID="attrs" runat="server" />
