@@ -105,13 +105,12 @@ Module ShoppingService
     End Function
 
     Function Taxonomy(ByVal befid As String) As String
-        Dim cats = Catalog.Elements("category")
         If befid <> "" Then
             Dim c = FindCategory(befid)
             If c Is Nothing Then Return Result("0")
             Return Result("4", Forms(c), <taxonomy><%= TaxonomyForm(c) %></taxonomy>)
         End If
-        Return Result("4", <taxonomy><%= cats.Select(AddressOf TaxonomyForm) %></taxonomy>)
+        Return Result("4", <taxonomy><%= Catalog.Elements("category").Select(AddressOf TaxonomyForm) %></taxonomy>)
     End Function
 
     Function ProductElement(ByVal p As XElement) As XElement
@@ -167,7 +166,7 @@ Module ShoppingService
             Return Result("3", <total-matches><%= products.Count %></total-matches>, <keyword><%= kw %></keyword>, Forms(c, kw), crumbs,
                           <attributes><%= groups %></attributes>, <products><%= page.Select(AddressOf ProductElement) %></products>)
         End If
-        Dim offers = If(products.Count > 0, products.SelectMany(Function(x) x.<offer>), c.Descendants("offer").Where(Function(o) o.Parent Is c AndAlso Has(o.@title, kw))).ToList()
+        Dim offers = If(products.Count > 0, products.SelectMany(Function(x) x.<offer>), c.Elements("offer").Where(Function(o) Has(o.@title, kw))).ToList()
         If offers.Count = 0 Then Return Result("0", <keyword><%= kw %></keyword>, Forms(c, kw))
         Dim offerPage = Sorted(offers, p("sb"), p("so"), AddressOf Price, Function(o) o.@store).Skip(skip).Take(perPage)
         Return Result("2", <total-matches><%= offers.Count %></total-matches>, <keyword><%= kw %></keyword>, Forms(c, kw), crumbs,
