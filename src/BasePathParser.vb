@@ -20,7 +20,7 @@ Public Class BasePathParser
             Dim j As Integer = FileName.IndexOf(EndPriznak, i)
             If j = -1 Then
                 If Not String.IsNullOrEmpty(s) Then
-                    j = FileName.IndexOf(s)
+                    j = FileName.IndexOf(s, i)
                 Else : j = FileName.Length
                 End If
             End If

@@ -82,7 +82,7 @@ Public Class NavString
 
         If fpt = "product-prices" Or fpt = "product-info" Or fpt = "reviews" Or fpt = "full-description" Then
             If domain_title <> "" Then
-                ns1 &= "&nbsp;>&nbsp;" & domain_title
+                ns1 &= "&nbsp;>&nbsp;" & HttpUtility.HtmlEncode(domain_title)
             End If
             If fpt = "product-prices" Then
                 ns1 &= "&nbsp;>&nbsp;<span style='font-weight:normal'>Compare prices</span>"

@@ -142,8 +142,10 @@ Public Class PageTypePathParser
     Public Function SetPageType_For_Single_Category() As String
         Dim strResult As String
         ' Takes the text before the first dot, lowered, without an "s_" prefix. "S_Help.aspx"
-        ' gives "help".
-        If FileName.ToLower.StartsWith("s_") Then
+        ' gives "help". A name with no dot gives "404".
+        If FileName.IndexOf(".") = -1 Then
+            strResult = "404"
+        ElseIf FileName.ToLower.StartsWith("s_") Then
             strResult = FileName.Substring(2, FileName.IndexOf(".") - 2).ToLower
         Else
             strResult = FileName.Substring(0, FileName.IndexOf(".")).ToLower

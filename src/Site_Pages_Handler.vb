@@ -25,17 +25,18 @@ Public Class vPage : Inherits System.Web.UI.Page
         Dim FN As String = Context.Request.Url.AbsolutePath
         If FN.IndexOf("/") > -1 Then FN = FN.Substring(FN.LastIndexOf("/") + 1)
         ' Main function to correct site correct page:
-        Constans.LocalPath = Context.Server.MapPath("default.aspx")
-        If Constans.LocalPath.Length > 0 Then
+        Dim LocalPath As String = Context.Server.MapPath("default.aspx")
+        If LocalPath.Length > 0 Then
             ' Keeps the folder up to and including the last separator, so skin paths can be
             ' appended directly.
-            Constans.LocalPath = Constans.LocalPath.Substring(0, Constans.LocalPath.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
+            LocalPath = LocalPath.Substring(0, LocalPath.LastIndexOf(IO.Path.DirectorySeparatorChar) + 1)
         End If
+        Constans.LocalPath = LocalPath
         Dim PT As PageTypePathParser = New PageTypePathParser(FN)
 
         Dim path As String = Constans.Skin & "/" & PT.PageType & ".ascx"
         ' A page type with no matching .ascx in the skin folder falls back to 404.ascx.
-        If IO.File.Exists(Constans.LocalPath & path) = False Then
+        If IO.File.Exists(LocalPath & path) = False Then
             path = Constans.Skin & "/404.ascx"
         End If
 

@@ -33,13 +33,15 @@ Public Class buy_Page
             Dim hf As New HelpFunctions
             t = hf.ConvertOfferUrlBack(t)
             Dim repl_url As String = t
-            Constans.Counter += 1
-            If Constans.Counter > 9 Then
-                Constans.Counter = 0
-                If SwitchLinkinId <> LinkIn_id Or SwitchLinkinId <> deal_LinkIn_id Or SwitchLinkinId <> NewDealID Then
-                    t = ReplaceLinkinID(t, deal_LinkIn_id)
+            SyncLock GetType(Constans)
+                Constans.Counter += 1
+                If Constans.Counter > 9 Then
+                    Constans.Counter = 0
+                    If SwitchLinkinId <> LinkIn_id And SwitchLinkinId <> deal_LinkIn_id And SwitchLinkinId <> NewDealID Then
+                        t = ReplaceLinkinID(t, deal_LinkIn_id)
+                    End If
                 End If
-            End If
+            End SyncLock
             If SwitchLinkinId = LinkIn_id Then
                 t = ReplaceTestLinkinID(t, LinkIn_id, deal_LinkIn_id)
             End If

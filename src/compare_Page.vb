@@ -42,6 +42,7 @@ Public Class compare_Page
                 Do While i > -1
                     i = i + 4
                     b = FileName.IndexOf("=on", i)
+                    If b = -1 Then Exit Do
                     xml_ids = xml_ids & FileName.Substring(i, b - i) & "-"
                     i = FileName.IndexOf("pid-", b)
                 Loop
@@ -53,10 +54,10 @@ Public Class compare_Page
             xml_ids = bpp.GetParameter(FileName, "~pi-", "~", "")
         End If
 
-        FileName = "x~pi-" & xml_ids & Constans.Ext
-
         compare_ApiUrl = compare_ApiUrl & bf.AddIfNotEmpty("/SF-2/PID-", xml_ids, "")
         compare_ApiUrl = compare_ApiUrl & bf.AddIfNotEmpty("/NM-", bpp.GetParameter(FileName, "~nm-", "~", ""), ConfigurationManager.AppSettings("ResultsPerPage"))
+
+        FileName = "x~pi-" & xml_ids & Constans.Ext
 
         Xml = bf.GetHtml2(compare_ApiUrl)
 

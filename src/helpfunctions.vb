@@ -160,11 +160,11 @@ Public Class HelpFunctions
             If Mode = 1 Then
                 ReturnStr = _
                     "<img src=""images/" & Constans.Skin & "/stars/" & ProductRatingImage & "stars.gif"" " & _
-                    "align=absmiddle vspace=5 alt=""" & ProductTitle & " " & System.Configuration.ConfigurationManager.AppSettings("cDomain") & " rating (" & ProductRating & "/5)"">"
+                    "align=absmiddle vspace=5 alt=""" & HttpUtility.HtmlAttributeEncode(ProductTitle) & " " & System.Configuration.ConfigurationManager.AppSettings("cDomain") & " rating (" & ProductRating & "/5)"">"
             Else
                 ReturnStr = _
                     "<b>Product rating:</b>&nbsp;<img src=""images/" & Constans.Skin & "/stars/" & ProductRatingImage & "stars.gif"" " & _
-                    "align=absmiddle alt=""" & ProductTitle & " " & System.Configuration.ConfigurationManager.AppSettings("cDomain") & " rating (" & ProductRating & "/5)"">"
+                    "align=absmiddle alt=""" & HttpUtility.HtmlAttributeEncode(ProductTitle) & " " & System.Configuration.ConfigurationManager.AppSettings("cDomain") & " rating (" & ProductRating & "/5)"">"
             End If
         Else
             ReturnStr = ""
@@ -223,14 +223,15 @@ Public Class HelpFunctions
     End Function
 
     Public Function SwapSymbol(ByVal S As String, ByVal S1 As String, ByVal S2 As String) As String
-        S = S.Replace(S2, "?")
+        S = S.Replace(S2, vbNullChar)
         S = S.Replace(S1, S2)
-        S = S.Replace("?", S1)
+        S = S.Replace(vbNullChar, S1)
         Return S
     End Function
 
     Public Function AbsRating(ByVal Rating As String) As String
         Dim RatingStr As String = ""
+        If Len(Rating) > 3 AndAlso Rating.IndexOf(".") = 1 Then Rating = Rating.Substring(0, 3)
 
         Select Case Rating
             Case "", "0", "0.0", "0.00"
@@ -298,7 +299,12 @@ Public Class HelpFunctions
             For Each Param In Params
                 Position = Param.IndexOf("=")
                 If Position > -1 Then
-                    SortedParamsList.Add(ConvertValueName(Param.Substring(0, Position)), Param.Substring(Position + 1))
+                    Dim Name As String = ConvertValueName(Param.Substring(0, Position))
+                    If SortedParamsList.ContainsKey(Name) Then
+                        SortedParamsList(Name) &= "&" & Name & Param.Substring(Position)
+                    Else
+                        SortedParamsList.Add(Name, Param.Substring(Position + 1))
+                    End If
                 End If
             Next
             Dim DictItem As DictionaryEntry
@@ -333,7 +339,7 @@ Public Class HelpFunctions
                 End If
             End If
         Next
-        NewUrl = NewUrl.Substring(0, NewUrl.Length - 1)
+        If NewUrl <> "" Then NewUrl = NewUrl.Substring(0, NewUrl.Length - 1)
         If Not HeaderUrl = "" Then
             NewUrl = HeaderUrl.Replace("%3A", ":").Replace("%2F", "/") & "?" & NewUrl
         Else
@@ -601,7 +607,8 @@ Public Class HelpFunctions
         If String.IsNullOrEmpty(ZipCode) Then ZipCode = Context.Request.Params("ZipCode")
         If Not String.IsNullOrEmpty(ZipCode) Then
             Dim CookieUserSettings As New HttpCookie(Constans.cDomain & "_UserSettings")
-            CookieUserSettings.Values.Add("ZIP", ZipCode)
+            If Not Context.Request.Cookies(Constans.cDomain & "_UserSettings") Is Nothing Then CookieUserSettings.Values.Add(Context.Request.Cookies(Constans.cDomain & "_UserSettings").Values)
+            CookieUserSettings.Values("ZIP") = ZipCode
             CookieUserSettings.Expires = System.DateTime.Now.Add(New TimeSpan(1000, 0, 0, 0))
             Context.Response.Cookies.Add(CookieUserSettings)
         ElseIf Not Context.Request.Cookies(Constans.cDomain & "_UserSettings") Is Nothing Then
@@ -615,7 +622,8 @@ Public Class HelpFunctions
     Public Function SetGetViewType(ByVal Context As HttpContext, ByVal ViewType As String) As String
         If Not String.IsNullOrEmpty(ViewType) Then
             Dim CookieUserSettings As New HttpCookie(Constans.cDomain & "_UserSettings")
-            CookieUserSettings.Values.Add("ViewType", ViewType)
+            If Not Context.Request.Cookies(Constans.cDomain & "_UserSettings") Is Nothing Then CookieUserSettings.Values.Add(Context.Request.Cookies(Constans.cDomain & "_UserSettings").Values)
+            CookieUserSettings.Values("ViewType") = ViewType
             CookieUserSettings.Expires = System.DateTime.Now.Add(New TimeSpan(1000, 0, 0, 0))
             Context.Response.Cookies.Add(CookieUserSettings)
         Else

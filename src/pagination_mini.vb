@@ -33,7 +33,7 @@ Public Class pagination_mini
                 If i > k Then
                     BeginNum = CType((j - 1) * k + 1, String)
                     If j * k <= i Then EndNum = CType(j * k, String) Else EndNum = _TotalMatches
-                    TotalPages = CType(i \ k + 1, String)
+                    TotalPages = CType((i - 1) \ k + 1, String)
                 Else
                     BeginNum = "1"
                     EndNum = _TotalMatches

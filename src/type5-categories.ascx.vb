@@ -58,12 +58,12 @@ Public Class type5Categories_Page
 
         Dim sXml As String = ""
         ' The taxonomy is fetched once and kept in the application cache under "TY2". It is
-        ' fetched again only when that entry is absent.
+        ' fetched again only when that entry is absent. An empty answer is not kept.
         If Context.Cache("TY2") Is Nothing Then
 
             Dim scf As New scFunctions
             sXml = bf.GetHtml(scf.GetApiUrl & "/TY-2")
-            Context.Cache("TY2") = sXml
+            If Not String.IsNullOrEmpty(sXml) Then Context.Cache("TY2") = sXml
         Else
             sXml = Context.Cache("TY2")
 

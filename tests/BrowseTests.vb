@@ -14,6 +14,7 @@ Public Class BrowseTests
         Assert.Contains("$300.00&nbsp;-&nbsp;$342.00", html)
         Assert.Contains("3&nbsp;stores", html)
         Assert.Contains("4_5stars.gif", html)
+        Assert.Contains("alt=""32&quot; TV ", New HelpFunctions().ShowProductRatingImage("4.5", "4.5", "32"" TV"))
         Assert.Contains("<input type=""checkbox"" name=""pid-1101"" />", html)
         Assert.Contains("<a href=""d~c-Electronics~b-100.aspx"">Electronics</a>&nbsp;>&nbsp;Televisions", html)
         Assert.Contains("<a href=""m~c-Televisions~a-1001~b-110.aspx"">Sony</a> (6)", html)

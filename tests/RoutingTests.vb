@@ -14,6 +14,7 @@ Public Class RoutingTests
     <InlineData("p~p-12.rss", "rss_product-prices")>
     <InlineData("z~p-12.rss", "404")>
     <InlineData("S_Help.aspx", "help")>
+    <InlineData("s_help", "404")>
     <InlineData("myterms.aspx", "myterms")>
     <InlineData("Compare.aspx", "compare")>
     <InlineData("default.aspx", "default")>
@@ -30,6 +31,7 @@ Public Class RoutingTests
         Assert.Equal("us", bpp.GetParameter("s~q-tv~c-us.aspx", "c-"))
         Assert.Equal("tv", bpp.GetParameter("s~q-tv~c-us.aspx", "~q-"))
         Assert.Equal("none", bpp.GetParameter("s~q-tv.aspx", "~b-", "~", "none"))
+        Assert.Equal("110", bpp.GetParameter("m~q-site.aspx~b-110.aspx", "~b-"))
     End Sub
 
     <Fact>

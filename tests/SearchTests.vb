@@ -46,6 +46,10 @@ Public Class SearchTests
 
     <Fact>
     Public Sub CategoryNamesTurnIntoTheirIds()
+        Web.HttpRuntime.Cache.Remove("TY2")
+        Net.WebRequest.DefaultWebProxy = New Net.WebProxy("http://127.0.0.1:1") ' the taxonomy fetch fails, and nothing is kept
+        InRequest("http://127.0.0.1/c~q-tv.aspx", Sub() Assert.Throws(Of Xml.XmlException)(Function() New type5Categories_Page().ConvertCategoryToBEFID("Electronics")))
+        Assert.Null(Web.HttpRuntime.Cache("TY2"))
         Dim wc As New Net.WebClient
         wc.Proxy = New Net.WebProxy("http://127.0.0.1:8081")
         Web.HttpRuntime.Cache("TY2") = wc.DownloadString(New scFunctions().GetApiUrl() & "/TY-2")

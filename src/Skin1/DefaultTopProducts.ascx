@@ -4,7 +4,7 @@
 <% SetXmlDataSource1() %>
 <asp:XmlDataSource ID="XmlDataSource1" runat="server" XPath="dsp/result/products/product" />
 <asp:Repeater ID="MyRepeater" runat="server" DataSourceID="XmlDataSource1"><ItemTemplate><%# AddToCompare(XPath("@id")) %>
-<p><a href="p~p-<%# XPath("@id") & Constans.Ext %>"><%# XPath("@title") %></a><br /><%# New HelpFunctions().ShowPrices(XPath("@min-price"), XPath("@max-price")) %></p>
+<p><a href="p~p-<%# XPath("@id") & Constans.Ext %>"><%# HttpUtility.HtmlEncode(XPath("@title")) %></a><br /><%# New HelpFunctions().ShowPrices(XPath("@min-price"), XPath("@max-price")) %></p>
 </ItemTemplate></asp:Repeater>
 <a href="x~pi<%= CompareIDs & Constans.Ext %>">compare these products</a>
 </div>

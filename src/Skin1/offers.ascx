@@ -14,7 +14,7 @@
 <uc:pagination_mini runat="server" TotalMatches='<%# XPath("total-matches") %>' />
 <div><%# SetViewType(XPath("form/@id"), XPath("form/@url")) %></div>
 <asp:Repeater runat="server" DataSource='<%# XPathSelect("store-offers/store-offer") %>'><HeaderTemplate><table class="offers <%# ViewType %>"></HeaderTemplate><ItemTemplate>
-<tr><td><b><%# XPath("@title") %></b><%# If(ViewType = "text", "", "<br />from " & XPath("@store")) %></td>
+<tr><td><b><%# HttpUtility.HtmlEncode(XPath("@title")) %></b><%# If(ViewType = "text", "", "<br />from " & XPath("@store")) %></td>
 <td><%# If(ViewType = "grid", XPath("@store"), "") %></td><td><b><%# hf.AddCurrencySign(XPath("@price")) %></b></td>
 <td><a class="buy" href="<%# hf.CreateBuyLink(XPath("offer-url"), "") %>">Buy</a></td></tr>
 </ItemTemplate><FooterTemplate></table></FooterTemplate></asp:Repeater>

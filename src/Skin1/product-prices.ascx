@@ -10,7 +10,7 @@
 <asp:Repeater ID="MyRepeater" runat="server" DataSourceID="XmlDataSource1"><ItemTemplate>
 <%# nav.SetVars(XPath("top-level-form/@id"), XPath("top-level-form/@name"), XPath("parent-form/@id"), XPath("parent-form/@name"), XPath("form/@id"), XPath("form/@name"), XPath("form/@url"), XPath("@type"), "", XPath("product/@title")) %>
 <%# SetBEFID(XPath("product/@category-id")) %><%# SetAmazonItemID() %>
-<h1><%# XPath("product/@title") %></h1>
+<h1><%# HttpUtility.HtmlEncode(XPath("product/@title")) %></h1>
 <img src="<%# XPath("product/@image") %>" alt="" width="120" />
 <p><%# XPath("product/description") %></p>
 <p><a href="i~p-<%# XPath("product/@id") & Constans.Ext %>">Product details</a> | <a href="r~p-<%# XPath("product/@id") & "~b-" & BEFID & AmazonItemID & Constans.Ext %>">Reviews</a></p>

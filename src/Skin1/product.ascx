@@ -34,16 +34,16 @@ function hideddrivetip() { document.getElementById("tip").style.display = "none"
 <form action="compare<%# Constans.Ext %>" method="get">
 <asp:Repeater runat="server" Visible='<%# ViewType = "list" %>' DataSource='<%# XPathSelect("products/product") %>'><HeaderTemplate><table class="list"></HeaderTemplate><ItemTemplate>
 <tr><td><input type="checkbox" name="pid-<%# XPath("@id") %>" /></td><td><img src="<%# XPath("@image") %>" alt="" width="60" /></td>
-<td><a class="product" href="<%# New scFunctions().CreateLinkFromURL1(XPath("@url")) %>"><%# XPath("@title") %></a><br /><%# XPath("description") %><br /><%# New HelpFunctions().ShowProductRatingImage(XPath("@rating"), XPath("@rating"), XPath("@title")) %></td>
+<td><a class="product" href="<%# New scFunctions().CreateLinkFromURL1(XPath("@url")) %>"><%# HttpUtility.HtmlEncode(XPath("@title")) %></a><br /><%# XPath("description") %><br /><%# New HelpFunctions().ShowProductRatingImage(XPath("@rating"), XPath("@rating"), XPath("@title")) %></td>
 <td><b><%# New HelpFunctions().ShowPrices(XPath("@min-price"), XPath("@max-price")) %></b><br /><%# New HelpFunctions().StoreOffers(XPath("@store-count"), "") %></td></tr>
 </ItemTemplate><FooterTemplate></table></FooterTemplate></asp:Repeater>
 <asp:Repeater runat="server" Visible='<%# ViewType = "grid" %>' DataSource='<%# XPathSelect("products/product") %>'><ItemTemplate>
 <div class="grid" style="display:inline-block;width:30%;vertical-align:top;margin:4px"><img src="<%# XPath("@image") %>" alt="" width="100" /><br />
-<input type="checkbox" name="pid-<%# XPath("@id") %>" /><a class="product" href="<%# New scFunctions().CreateLinkFromURL1(XPath("@url")) %>"><%# XPath("@title") %></a><br />
+<input type="checkbox" name="pid-<%# XPath("@id") %>" /><a class="product" href="<%# New scFunctions().CreateLinkFromURL1(XPath("@url")) %>"><%# HttpUtility.HtmlEncode(XPath("@title")) %></a><br />
 <b><%# New HelpFunctions().ShowPrices(XPath("@min-price"), XPath("@max-price")) %></b> <%# New HelpFunctions().StoreOffers(XPath("@store-count"), "") %><br /><%# New HelpFunctions().ShowProductRatingImage(XPath("@rating"), XPath("@rating"), XPath("@title"), 1) %></div>
 </ItemTemplate></asp:Repeater>
 <asp:Repeater runat="server" Visible='<%# ViewType = "text" %>' DataSource='<%# XPathSelect("products/product") %>'><ItemTemplate>
-<div class="text"><input type="checkbox" name="pid-<%# XPath("@id") %>" /><a class="product" href="<%# New scFunctions().CreateLinkFromURL1(XPath("@url")) %>"><%# XPath("@title") %></a> - <%# New HelpFunctions().ShowPrices(XPath("@min-price"), XPath("@max-price")) %>, <%# New HelpFunctions().StoreOffers(XPath("@store-count"), "") %></div>
+<div class="text"><input type="checkbox" name="pid-<%# XPath("@id") %>" /><a class="product" href="<%# New scFunctions().CreateLinkFromURL1(XPath("@url")) %>"><%# HttpUtility.HtmlEncode(XPath("@title")) %></a> - <%# New HelpFunctions().ShowPrices(XPath("@min-price"), XPath("@max-price")) %>, <%# New HelpFunctions().StoreOffers(XPath("@store-count"), "") %></div>
 </ItemTemplate></asp:Repeater>
 <input type="submit" value="Compare checked products" />
 </form>

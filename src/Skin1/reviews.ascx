@@ -8,7 +8,7 @@
 <asp:Repeater ID="MyRepeater" runat="server" DataSourceID="XmlDataSource1"><ItemTemplate>
 <%# nav.SetVars(XPath("top-level-form/@id"), XPath("top-level-form/@name"), XPath("parent-form/@id"), XPath("parent-form/@name"), XPath("form/@id"), XPath("form/@name"), XPath("form/@url"), XPath("@type"), "", XPath("products/product/@title")) %>
 <%# SetAmazonItemID(XPath("products/product/@category-id")) %>
-<h1><%# XPath("products/product/@title") %></h1>
+<h1><%# HttpUtility.HtmlEncode(XPath("products/product/@title")) %></h1>
 <img src="<%# XPath("products/product/@image") %>" alt="" width="120" />
 <p><a href="p~p-<%# XPath("products/product/@id") & Constans.Ext %>">Compare prices</a> | <a href="i~p-<%# XPath("products/product/@id") & Constans.Ext %>">Product details</a></p>
 </ItemTemplate></asp:Repeater>

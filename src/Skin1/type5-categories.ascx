@@ -11,7 +11,7 @@
 <table class="categories"><tr><td valign="top">
 <asp:Repeater runat="server" DataSource='<%# XPathSelect("categories/category") %>'><ItemTemplate><%# If(Container.ItemIndex > 0 AndAlso Container.ItemIndex Mod (CategoriesNumber + 1) = 0, "</td><td valign=""top"">", "") %>
 <h3><a href="<%# CreateUrl(XPath("@url"), XPath("@name")) %>"><%# XPath("@name") %></a></h3>
-<asp:Repeater runat="server" DataSource='<%# XPathSelect("offer") %>'><ItemTemplate><p><%# XPath("@title") %> from <%# XPath("@store") %>: <b><%# hf.AddCurrencySign(XPath("@price")) %></b> <a class="buy" href="<%# hf.CreateBuyLink(XPath("offer-url"), "") %>">Buy</a></p>
+<asp:Repeater runat="server" DataSource='<%# XPathSelect("offer") %>'><ItemTemplate><p><%# HttpUtility.HtmlEncode(XPath("@title")) %> from <%# XPath("@store") %>: <b><%# hf.AddCurrencySign(XPath("@price")) %></b> <a class="buy" href="<%# hf.CreateBuyLink(XPath("offer-url"), "") %>">Buy</a></p>
 </ItemTemplate></asp:Repeater>
 </ItemTemplate></asp:Repeater>
 </td></tr></table>
