@@ -27,10 +27,6 @@ Public Class BaseFunctions
         End Try
     End Function
 
-    Public Function GetHtml2(ByVal Url As String) As String
-        Return GetHtml(Url)
-    End Function
-
     ''' <summary>
     ''' Prefix and value; prefix and default where value is empty; "" where both are empty.
     ''' </summary>

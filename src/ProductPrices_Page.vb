@@ -109,7 +109,7 @@ Public Class ProductPrices_Page
             APIurl = APIurl & "/nd-100/sby-1" ' NewDepth, sorted by value by default
 
 
-            Xml = bf.GetHtml2(APIurl)
+            Xml = bf.GetHtml(APIurl)
         End If
 
         ' Runs on Xml handed in by a parent as well as on Xml fetched here.

@@ -59,7 +59,7 @@ Public Class compare_Page
 
         FileName = "x~pi-" & xml_ids & Constans.Ext
 
-        Xml = bf.GetHtml2(compare_ApiUrl)
+        Xml = bf.GetHtml(compare_ApiUrl)
 
         Dim hf As New HelpFunctions
         ResultType = hf.GetResultType(Xml)

@@ -12,7 +12,7 @@ Public Class directory_Page
         fn = bf.GetFileName(Me.Context.Request.Url.AbsolutePath)
         APIurl = APIurl & "/ty-2"
         APIurl = APIurl & bf.AddIfNotEmpty("/BEFID-", bpp.GetParameter(fn, "~b-", "~", ""), "")
-        xml = bf.GetHtml2(APIurl)
+        xml = bf.GetHtml(APIurl)
         SetXmlDataSource(xml)
         Return ""
     End Function

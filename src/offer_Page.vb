@@ -36,7 +36,7 @@ Public Class offer_Page
             ZipCode = hf.GetZipCode(Me.Context, bpp.GetParameter(FileName, "~z-", "~", ""))
             APIurl = APIurl & bf.AddIfNotEmpty("/ZC-", ZipCode, "")
 
-            Xml = bf.GetHtml2(APIurl)
+            Xml = bf.GetHtml(APIurl)
         End If
         Xml = hf.SecureOfferUrls(Xml)
         SetXmlDataSource(Xml)

@@ -69,7 +69,7 @@ Public Class productInfo_Page
             ' Appended without AddIfNotEmpty because the empty case has already left the request.
             APIurl = APIurl & "/SF-2/PID-" & ProductId
 
-            Xml = bf.GetHtml2(APIurl)
+            Xml = bf.GetHtml(APIurl)
         End If
 
         SetXmlDataSource(Xml)

@@ -51,7 +51,7 @@ Public Class products_Page
         ApiUrl = ApiUrl & bf.AddIfNotEmpty("/so-", bpp.GetParameter(FileName, "~o-", "~", ""), "") ' Sort Order
         ApiUrl = ApiUrl & bf.AddIfNotEmpty("/ZC-", bpp.GetParameter(FileName, "~z-", "~", ""), "")
 
-        Xml = bf.GetHtml2(ApiUrl)
+        Xml = bf.GetHtml(ApiUrl)
         ResultType = New HelpFunctions().GetResultType(Xml)
     End Sub
 

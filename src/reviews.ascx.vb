@@ -35,7 +35,7 @@ Public Class reviews_Page
             sPageNumber = bpp.GetParameter(FileName, "~i-", "~", "1")
 
             ' Any "%26" in the built URL is turned back into "&" before the request.
-            AmazonXml = bf.GetHtml2(loAmazon.GetAmazonUrl(sItemID, "Large", "ItemLookup", sPageNumber).Replace("%26", "&"))
+            AmazonXml = bf.GetHtml(loAmazon.GetAmazonUrl(sItemID, "Large", "ItemLookup", sPageNumber).Replace("%26", "&"))
 
         End If
 

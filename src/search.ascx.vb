@@ -57,7 +57,7 @@ Public Class search_Page
         ApiUrl = ApiUrl & bf.AddIfNotEmpty("/NA-", bpp.GetParameter(FileName, "~na-", "~", ""), ConfigurationManager.AppSettings("NA"))
         ApiUrl = ApiUrl & bf.AddIfNotEmpty("/ZC-", ZipCode, "")
 
-        Xml = bf.GetHtml2(ApiUrl)
+        Xml = bf.GetHtml(ApiUrl)
         ResultType = hf.GetResultType(Xml)
     End Sub
 

@@ -44,7 +44,7 @@ Public Class type5Categories_Page
             ' Falls back to 20 results when the path gives no "~nm-".
             APIurl = APIurl & bf.AddIfNotEmpty("/nm-", bpp.GetParameter(FileName, "~nm-", "~", ""), "20")
 
-            Xml = bf.GetHtml2(APIurl)
+            Xml = bf.GetHtml(APIurl)
         End If
 
         Xml = hf.SecureOfferUrls(Xml)

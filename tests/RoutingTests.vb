@@ -62,6 +62,6 @@ Public Class BaseFunctionsTests
         Assert.Equal("", bf.vSubString("x/xPP-Televisions", "/xDN-", "-"))
         Assert.Equal("d~c-Home_%26_Garden~b-1.aspx", bf.Csu("d~c-Home & Garden~b-1.aspx"))
         Assert.Equal("m~c-TV.aspx", bf.GetFileName("/shop/m~c-TV.aspx"))
-        Assert.Equal("", bf.GetHtml2(""))
+        Assert.Equal("", bf.GetHtml(""))
     End Sub
 End Class
