@@ -62,12 +62,12 @@ Public Class NavString
 
         If Not String.IsNullOrEmpty(form_name) Then
             Dim hf As New HelpFunctions
-            Dim fref1 = hf.CreateLinkFromUrl1AndTitleWithoutKeywords(form_url, form_name, form_id)
-            If fref1.ToLower = fn.ToLower Or _
-                (bpp.GetParameter(fref1, "~b-", "~", "") = bpp.GetParameter(fn, "~b-", "~", "") And bpp.GetParameter(fn, "~q-", "~", "") = "" And bpp.GetParameter(fn, "~a-", "~", "") = "") Then
+            Dim formLink = hf.CreateLinkFromUrl1AndTitleWithoutKeywords(form_url, form_name, form_id)
+            If formLink.ToLower = fn.ToLower Or _
+                (bpp.GetParameter(formLink, "~b-", "~", "") = bpp.GetParameter(fn, "~b-", "~", "") And bpp.GetParameter(fn, "~q-", "~", "") = "" And bpp.GetParameter(fn, "~a-", "~", "") = "") Then
                 ns1 &= "&nbsp;>&nbsp;" & form_name
             Else
-                ns1 &= "&nbsp;>&nbsp;<a href=""" & fref1 & """>" & form_name & "</a>"
+                ns1 &= "&nbsp;>&nbsp;<a href=""" & formLink & """>" & form_name & "</a>"
             End If
         End If
 
@@ -120,14 +120,14 @@ Public Class NavString
                                                            ) As String
 
         If bType = "term" Then
-            Dim ffr = "s~q-" & resultPhrase.Replace(" ", "_") & bf.AddIfNotEmpty("~b-", form_id, "") & Constans.Ext
-            Dim rz As Boolean = (fn.ToLower = "s~q-" & searchPhrase.Replace(" ", "_") & Constans.Ext)
+            Dim termLink = "s~q-" & resultPhrase.Replace(" ", "_") & bf.AddIfNotEmpty("~b-", form_id, "") & Constans.Ext
+            Dim isPhrasePage As Boolean = (fn.ToLower = "s~q-" & searchPhrase.Replace(" ", "_") & Constans.Ext)
 
-            If rz Or fn.ToLower = "s~q-" & searchPhrase.Replace(" ", "_") & "~b-" & form_id & Constans.Ext Or _
+            If isPhrasePage Or fn.ToLower = "s~q-" & searchPhrase.Replace(" ", "_") & "~b-" & form_id & Constans.Ext Or _
                 bpp.GetParameter(fn, "~a-", "~", "") = "" Or fn.ToLower = "search.aspx" Then
                 NavStringFromBreadCrumbs &= "&nbsp;>&nbsp;" & resultPhrase
             Else
-                NavStringFromBreadCrumbs &= "&nbsp;>&nbsp;<a href=" & ffr & ">" & resultPhrase & "</a>"
+                NavStringFromBreadCrumbs &= "&nbsp;>&nbsp;<a href=" & termLink & ">" & resultPhrase & "</a>"
             End If
         End If
 
@@ -137,11 +137,11 @@ Public Class NavString
             End If
             bcUrlValue &= urlValue
 
-            Dim fr As String = bpp.SetParameter(fn, "~a-", bcUrlValue)
-            If fn.ToLower = fr.ToLower Then
+            Dim attributeLink As String = bpp.SetParameter(fn, "~a-", bcUrlValue)
+            If fn.ToLower = attributeLink.ToLower Then
                 NavStringFromBreadCrumbs &= "&nbsp;>&nbsp;" & displayValue
             Else
-                NavStringFromBreadCrumbs &= "&nbsp;>&nbsp;<a href=""" & fr & """>" & displayValue & "</a>"
+                NavStringFromBreadCrumbs &= "&nbsp;>&nbsp;<a href=""" & attributeLink & """>" & displayValue & "</a>"
             End If
         End If
         Return ""

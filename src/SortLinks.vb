@@ -37,16 +37,16 @@ Public Class SortLinks
         Dim Result As String
         Dim i As Integer
         Dim ParamName, ParamValue, NewParamValue, AdditionalHtmlAttr, key As String
-        Dim LinkStart As String
-        Dim NewFileName As String, current_value As String = bpp.GetParameter(fn, "~s-", "~", "")
-        Dim ps As String, pt As String = bpp.GetParameter(fn, "~o-", "~", "")
+        Dim Links As String
+        Dim current_value As String = bpp.GetParameter(fn, "~s-", "~", "")
+        Dim reverse_order As String, current_order As String = bpp.GetParameter(fn, "~o-", "~", "")
 
         Dim n As String = vbCrLf
 
         If String.IsNullOrEmpty(current_value) Then current_value = DefaultSortType
         If Divider = "" Then Divider = "&nbsp;|&nbsp;"
 
-        LinkStart = BeginString
+        Links = BeginString
         For i = 0 To SortParams.Count - 1
             ParamName = SortParams.GetKey(i)
             ParamName = ParamName.Substring(1)
@@ -66,37 +66,37 @@ Public Class SortLinks
             End If
 
             If ParamValue = current_value Then
-                If Not String.IsNullOrEmpty(pt) Then
-                    NewParamValue = pt
+                If Not String.IsNullOrEmpty(current_order) Then
+                    NewParamValue = current_order
                 End If
                 If NewParamValue = "1" Then
-                    ps = "2"
+                    reverse_order = "2"
                     AdditionalHtmlAttr = "Click to Sort High to Low"
                 Else
-                    ps = "1"
+                    reverse_order = "1"
                     AdditionalHtmlAttr = "Click to Sort Low to High"
                 End If
 
                 If String.IsNullOrEmpty(key) Then
                     'active sort link
-                    LinkStart = LinkStart & "<b>" & ParamName & "</b>" & "&nbsp;<a href=" & """" & bpp.SetParameter(bpp.SetParameter(fn, "~s-", ParamValue), "~o-", ps) & """" & "><img alt=" & """" & AdditionalHtmlAttr & """" & " src=images/" & Constans.Skin & "/sort" & NewParamValue & ".gif align=absmiddle border=0></a>" & Divider & n
+                    Links = Links & "<b>" & ParamName & "</b>" & "&nbsp;<a href=" & """" & bpp.SetParameter(bpp.SetParameter(fn, "~s-", ParamValue), "~o-", reverse_order) & """" & "><img alt=" & """" & AdditionalHtmlAttr & """" & " src=images/" & Constans.Skin & "/sort" & NewParamValue & ".gif align=absmiddle border=0></a>" & Divider & n
                 Else
-                    LinkStart = LinkStart & "<b>" & ParamName & "</b>" & "&nbsp;<a href=" & """" & bpp.SetParameter(bpp.SetParameter(fn, "~s-", ParamValue), "~o-", ps) & """" & "></a>" & Divider & n
+                    Links = Links & "<b>" & ParamName & "</b>" & "&nbsp;<a href=" & """" & bpp.SetParameter(bpp.SetParameter(fn, "~s-", ParamValue), "~o-", reverse_order) & """" & "></a>" & Divider & n
                 End If
             Else
                 If ParamValue = "10" Then
-                    LinkStart = LinkStart & "<b>" & ParamName & "</b>" & Divider & n
+                    Links = Links & "<b>" & ParamName & "</b>" & Divider & n
                 Else
                     If NewParamValue = "1" Then
                         AdditionalHtmlAttr = "Click to Sort Low to High"
                     Else
                         AdditionalHtmlAttr = "Click to Sort High to Low"
                     End If
-                    LinkStart = LinkStart & "<a href=""" & bpp.SetParameter(bpp.SetParameter(fn, "~s-", ParamValue), "~o-", NewParamValue) & """" & " title=""" & AdditionalHtmlAttr & """>" & ParamName & "</a>" & Divider & n
+                    Links = Links & "<a href=""" & bpp.SetParameter(bpp.SetParameter(fn, "~s-", ParamValue), "~o-", NewParamValue) & """" & " title=""" & AdditionalHtmlAttr & """>" & ParamName & "</a>" & Divider & n
                 End If
             End If
         Next
-        Result = LinkStart.Substring(0, LinkStart.Length - (Divider.Length + 2)) & EndString & n
+        Result = Links.Substring(0, Links.Length - (Divider.Length + 2)) & EndString & n
         Return Result
     End Function
 

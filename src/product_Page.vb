@@ -25,8 +25,8 @@ Public Class product_Page
 
     Public Function SetViewType(ByVal CategoryFormID As String, ByVal CategoryFormUrl As String) As String
         Dim hf As New HelpFunctions
-        Dim bf As New BasePathParser
-        Dim cp As ViewTypeChooser
+        Dim bpp As New BasePathParser
+        Dim vtc As ViewTypeChooser
 
         ' A search.aspx path carries no parameters, so a link is built from the category URL and
         ' id to read the view type and feed the chooser.
@@ -35,13 +35,13 @@ Public Class product_Page
         End If
 
         ' Lower-cased before it is handed to the chooser.
-        ViewType = hf.SetGetViewType(Context, bf.GetParameter(FileName, "~vt-", "~", "")).ToLower
+        ViewType = hf.SetGetViewType(Context, bpp.GetParameter(FileName, "~vt-", "~", "")).ToLower
 
 
-        cp = New ViewTypeChooser
-        cp.FileName = FileName
-        cp.ViewType = ViewType
-        SetViewType = cp.CreateViewTypeChooser()
+        vtc = New ViewTypeChooser
+        vtc.FileName = FileName
+        vtc.ViewType = ViewType
+        SetViewType = vtc.CreateViewTypeChooser()
 
     End Function
 
