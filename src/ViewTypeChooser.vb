@@ -7,7 +7,6 @@ Public Class ViewTypeChooser
             ViewTypesString = "List,Grid,Text"
         End If
 
-        Dim bf As New BaseFunctions
         Dim vt, vt_link As String
         Dim bpp As New BasePathParser
         Dim ViewTypesHtml As String = "&nbsp;<b>View</b>:&nbsp;"

@@ -45,7 +45,6 @@ Public Class offer_Page
 
     Public Function SetViewType(ByVal CategoryFormID As String, ByVal CategoryFormUrl As String) As String
         If FileName.IndexOf("search.aspx") > -1 Then
-            Dim hf As New HelpFunctions
             FileName = hf.CreateLinkFromUrl1AndBEFID(CategoryFormUrl, CategoryFormID)
         End If
         ViewType = hf.SetGetViewType(Me.Context, bpp.GetParameter(FileName, "~vt-", "~", ""))

@@ -32,7 +32,7 @@ Public Class pagination
 
 
             Dim TM As Integer = CInt(_TotalMatches)
-            Dim Pages, i, j, k, page_number As Integer
+            Dim Pages, i, page_number As Integer
 
             Dim n As String = vbCrLf
 
@@ -65,7 +65,7 @@ Public Class pagination
                     Next20 = ""
                 End If
 
-                Pages = CInt(Int(CDbl(TM / ResultsPerPage)))
+                Pages = CInt(Int(TM / ResultsPerPage))
                 If TM - Pages * ResultsPerPage > 0 Then Pages = Pages + 1
 
                 Bar = Bar & BeginWord
@@ -73,7 +73,7 @@ Public Class pagination
                 Dim item_count_begin As Integer = 1
                 item_count_end = 10
                 If Pages > 10 Then
-                    item_count_begin = CDbl(Int(page_number / 10)) * 10
+                    item_count_begin = Int(page_number / 10) * 10
                     If item_count_begin = 0 Then item_count_begin = item_count_begin + 1
                     item_count_end = item_count_begin + 10
                     If item_count_end > Pages Then item_count_end = Pages

@@ -55,8 +55,6 @@ Public Class productInfo_Page
         ''
         If String.IsNullOrEmpty(Xml) Then
 
-            Dim bpp As New BasePathParser
-
             Dim ProductId As String = bpp.GetParameter(FileName, "~p-", "~", "")
 
             ' A product id is required. Server.Transfer ends the request without one.

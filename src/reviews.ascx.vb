@@ -84,7 +84,6 @@ Public Class reviews_Page
 
         Dim iResultsPerPage As Integer = 5
 
-        Dim sCurrentPage As String = sPageNumber
         Dim nCurrentPage As Integer
 
         Dim sFirstItemNumber As String = ""
@@ -93,7 +92,7 @@ Public Class reviews_Page
         If _TotalMatches <> "" And _TotalMatches <> "0" Then
             Dim iTotalMatches As Integer = CType(_TotalMatches, Integer)
 
-            nCurrentPage = CType(sCurrentPage, Integer)
+            nCurrentPage = CType(sPageNumber, Integer)
 
             If iTotalMatches > iResultsPerPage Then
                 sFirstItemNumber = ((nCurrentPage - 1) * (iResultsPerPage) + 1)
@@ -130,10 +129,9 @@ Public Class reviews_Page
 
         Dim iResultsPerPage As Integer = 5
 
-        Dim brID As String = vbCrLf
+        Dim n As String = vbCrLf
 
 
-        Dim sCurrentPage As String = sPageNumber
         Dim nCurrentPage As Integer
 
         Dim sNextLink, sPaginationNumbers As String
@@ -147,7 +145,7 @@ Public Class reviews_Page
 
             If iTotalMatches > iResultsPerPage Then
 
-                nCurrentPage = CType(sCurrentPage, Integer)
+                nCurrentPage = CType(sPageNumber, Integer)
 
                 ' The link appears only when matches remain past the current page. It shows the
                 ' smaller of 5 and the remainder: for 23 matches, page 2 says "See next 5" and
@@ -167,11 +165,11 @@ Public Class reviews_Page
 
                 ' Rounds up: 23 matches make Int(4.6) = 4 pages plus 1 for the remainder of 3,
                 ' giving 5 pages.
-                Dim sTotalPages As Integer = Int(iTotalMatches / iResultsPerPage)
+                Dim iTotalPages As Integer = Int(iTotalMatches / iResultsPerPage)
 
 
-                If iTotalMatches - sTotalPages * iResultsPerPage > 0 Then
-                    sTotalPages = sTotalPages + 1
+                If iTotalMatches - iTotalPages * iResultsPerPage > 0 Then
+                    iTotalPages = iTotalPages + 1
                 End If
 
                 sPaginationNumbers = sPaginationNumbers & "<b>Page</b> "
@@ -182,18 +180,18 @@ Public Class reviews_Page
                 _to = 10
                 ' Shows a window of pages once there are more than 10. Page 15 shows 10 to 20, and
                 ' pages 1 to 9 show 1 to 11, capped at the total.
-                If sTotalPages > 10 Then
+                If iTotalPages > 10 Then
                     from = Int(nCurrentPage / 10) * 10
                     If (from = 0) Then
                         from = from + 1
                     End If
                     _to = from + 10
-                    If _to > sTotalPages Then
-                        _to = sTotalPages
+                    If _to > iTotalPages Then
+                        _to = iTotalPages
                     End If
 
                 Else
-                    _to = sTotalPages
+                    _to = iTotalPages
                     from = 1
                 End If
                 Dim i As Integer
@@ -201,10 +199,10 @@ Public Class reviews_Page
 
                     If i = nCurrentPage Then
 
-                        sPaginationNumbers = sPaginationNumbers & "&#0183; <span class=pSelected>" & i & "</span>" & brID
+                        sPaginationNumbers = sPaginationNumbers & "&#0183; <span class=pSelected>" & i & "</span>" & n
 
                     Else
-                        sPaginationNumbers = sPaginationNumbers & "&#0183; <a href=""" & bpp.SetParameter(FileName, "~i-", i) & """>" & i & "</a>" & brID
+                        sPaginationNumbers = sPaginationNumbers & "&#0183; <a href=""" & bpp.SetParameter(FileName, "~i-", i) & """>" & i & "</a>" & n
 
 
                     End If
