@@ -23,17 +23,17 @@ Public Class pagination_mini
                 Dim bf As New BaseFunctions
                 Dim bpp As New BasePathParser
                 Dim FileName As String = bf.GetFileName(Me.Context.Request.Url.AbsolutePath)
-                Dim i, j, k As Integer
+                Dim TM, page_number, ResultsPerPage As Integer
                 PageNum = bpp.GetParameter(FileName, "~i-", "~", "1")
-                i = CType(_TotalMatches, Integer)
-                j = CType(PageNum, Integer)
-                k = CType(ConfigurationManager.AppSettings("ResultsPerPage"), Integer)
+                TM = CType(_TotalMatches, Integer)
+                page_number = CType(PageNum, Integer)
+                ResultsPerPage = CType(ConfigurationManager.AppSettings("ResultsPerPage"), Integer)
 
 
-                If i > k Then
-                    BeginNum = CType((j - 1) * k + 1, String)
-                    If j * k <= i Then EndNum = CType(j * k, String) Else EndNum = _TotalMatches
-                    TotalPages = CType((i - 1) \ k + 1, String)
+                If TM > ResultsPerPage Then
+                    BeginNum = CType((page_number - 1) * ResultsPerPage + 1, String)
+                    If page_number * ResultsPerPage <= TM Then EndNum = CType(page_number * ResultsPerPage, String) Else EndNum = _TotalMatches
+                    TotalPages = CType((TM - 1) \ ResultsPerPage + 1, String)
                 Else
                     BeginNum = "1"
                     EndNum = _TotalMatches
