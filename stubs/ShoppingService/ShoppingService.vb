@@ -99,7 +99,7 @@ Module ShoppingService
     End Function
 
     Function TaxonomyForm(ByVal c As XElement) As XElement
-        Dim f = <form id=<%= c.@id %> name=<%= c.@name %> url=<%= CategoryUrl(c) %>/>
+        Dim f = Form("form", c)
         If c.Elements("category").Any() Then f.Add(<taxonomy><%= c.Elements("category").Select(AddressOf TaxonomyForm) %></taxonomy>)
         Return f
     End Function
